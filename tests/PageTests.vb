@@ -65,6 +65,13 @@ Public Class PageTests
               "INSERT INTO productlevel VALUES (1,'Beta',1,0),(2,NULL,1,0),(3,'Alpha',1,0),(4,'Deleted',1,1),(5,'NotInventory',0,0)")
     End Sub
 
+    ''' <summary>Template id of shop 1, last updated in 2000, with the given link rows.</summary>
+    Private Shared Sub Template(templateID As Integer, linkRows As String)
+        ThreeBranches()
+        Query(BranchDB, "DELETE FROM DocumentTemplateShopLink WHERE TemplateID=" & templateID & "; DELETE FROM documenttemplate WHERE TemplateID=" & templateID &
+              "; INSERT INTO documenttemplate VALUES (" & templateID & ",1,'2000-01-01'); INSERT INTO DocumentTemplateShopLink VALUES " & linkRows)
+    End Sub
+
     <Fact>
     Public Sub ListsTheBranchDatabaseFilteredAndOrderedByName()
         ThreeBranches()
@@ -102,9 +109,7 @@ Public Class PageTests
 
     <Fact>
     Public Sub SaveReplacesTheLinksOfTheTemplate()
-        ThreeBranches()
-        Query(BranchDB, "DELETE FROM DocumentTemplateShopLink WHERE TemplateID=31; DELETE FROM documenttemplate WHERE TemplateID=31;" &
-              "INSERT INTO documenttemplate VALUES (31,1,'2000-01-01'); INSERT INTO DocumentTemplateShopLink VALUES (31,1,1),(31,2,1)")
+        Template(31, "(31,1,1),(31,2,1)")
 
         Dim html = Save("documenttypeid=3&DocumentID=31&DocumentShopID=1", "2", "3")
 
@@ -117,9 +122,7 @@ Public Class PageTests
 
     <Fact>
     Public Sub SaveWithNothingCheckedRemovesEveryLink()
-        ThreeBranches()
-        Query(BranchDB, "DELETE FROM DocumentTemplateShopLink WHERE TemplateID=41; DELETE FROM documenttemplate WHERE TemplateID=41;" &
-              "INSERT INTO documenttemplate VALUES (41,1,'2000-01-01'); INSERT INTO DocumentTemplateShopLink VALUES (41,1,1),(41,1,2)")
+        Template(41, "(41,1,1),(41,1,2)")
 
         Dim html = Save("documenttypeid=3&DocumentID=41&DocumentShopID=1")
 
@@ -130,9 +133,7 @@ Public Class PageTests
 
     <Fact>
     Public Sub SaveOfAValueThatIsNotANumberChangesNothing()
-        ThreeBranches()
-        Query(BranchDB, "DELETE FROM DocumentTemplateShopLink WHERE TemplateID=51; DELETE FROM documenttemplate WHERE TemplateID=51;" &
-              "INSERT INTO documenttemplate VALUES (51,1,'2000-01-01'); INSERT INTO DocumentTemplateShopLink VALUES (51,1,1)")
+        Template(51, "(51,1,1)")
 
         Dim html = Save("documenttypeid=3&DocumentID=51&DocumentShopID=1", "2", "x")
 
