@@ -58,7 +58,7 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
 
                         Dim obj_Data As New List(Of IPConnection_Data)
                         ' Only the first row is used. An empty list throws at obj_Data(0), the
-                        ' outer Catch swallows it, and no list is drawn.
+                        ' outer Catch shows its message, and no list is drawn.
                         obj_Data = Shops.GetIPConnection(objDB, objCnn, 1, "")
 
                         If (onlineMode = 1) Then
@@ -106,7 +106,7 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
             End If
 
         Catch ex As Exception
-
+            msgError.Text = ex.Message.ToString
         End Try
 
 
@@ -123,8 +123,8 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
     End Sub
     ''' <summary>
     ''' Fills ShowShop with one checkbox row per branch. Branches are productlevel rows with isinv=1
-    ''' and deleted=0, ordered by name. In online mode the branches and the existing links both come
-    ''' from head office.
+    ''' and deleted=0, ordered by name. In online mode, once head office is connected, the branches
+    ''' and the existing links both come from head office; else from the branch's own database.
     ''' </summary>
     Public Sub ShowReport()
 
@@ -137,7 +137,7 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
 
         Select Case Request.QueryString("documenttypeid")
             Case 17, 1002
-                If onlineMode = 1 Then
+                If onlineMode = 1 AndAlso objCnnHQ.State = ConnectionState.Open Then
 
                     dt_shop = objDB.List("SELECT * FROM productlevel WHERE isinv=1 AND deleted =0 ORDER BY productlevelname", objCnnHQ)
 
@@ -159,13 +159,13 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
         Dim i As Integer
         Dim y As Integer
 
-        objBuilder.Append("<table class=""adminlist"" cellspacing""1"">")
+        objBuilder.Append("<table class=""adminlist"" cellspacing=""1"">")
         objBuilder.Append("<thead>")
         objBuilder.Append("<tr style=""height:30px;"">")
         objBuilder.Append("<th style=""width:5%;""><input type=""checkbox"" id=""chks_11"" type=""checkbox"" class=""chks_11""></th>")
         objBuilder.Append("<th nowrap=""nowrap"">สาขา</th>")
         objBuilder.Append("</tr>")
-        objBuilder.Append("<thead>")
+        objBuilder.Append("</thead>")
 
         objBuilder.Append("<tbody>")
 
@@ -198,7 +198,7 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
 
                 ' A null branch name falls back to showing its id.
                 If Not IsDBNull(dt_shop.Rows(i).Item("productlevelname")) Then
-                    objBuilder.Append("<td style=""text-align:left;"">" & dt_shop.Rows(i).Item("productlevelname") & "</td>")
+                    objBuilder.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(dt_shop.Rows(i).Item("productlevelname")) & "</td>")
                 Else
                     objBuilder.Append("<td style=""text-align:left;"">" & dt_shop.Rows(i).Item("productlevelid") & "</td>")
                 End If

@@ -75,9 +75,10 @@ Public Class PageTests
     <Fact>
     Public Sub ListsTheBranchDatabaseFilteredAndOrderedByName()
         ThreeBranches()
-        Query(BranchDB, "DELETE FROM DocumentTemplateShopLink; INSERT INTO DocumentTemplateShopLink VALUES (11,1,3),(12,1,1),(11,2,1)")
+        Query(BranchDB, "DELETE FROM DocumentTemplateShopLink; INSERT INTO DocumentTemplateShopLink VALUES (11,1,3),(12,1,1),(11,2,1);" &
+              "INSERT INTO productlevel VALUES (6,'Central <B&C>',1,0)")
 
-        Assert.Equal({"2::2", "3:checked:Alpha", "1::Beta"}, Rows(GetPage("documenttypeid=3&DocumentID=11&DocumentShopID=1")))
+        Assert.Equal({"2::2", "3:checked:Alpha", "1::Beta", "6::Central &lt;B&amp;C&gt;"}, Rows(GetPage("documenttypeid=3&DocumentID=11&DocumentShopID=1")))
     End Sub
 
     <Fact>
@@ -90,6 +91,7 @@ Public Class PageTests
               "INSERT INTO DocumentTemplateShopLink VALUES (21,1,7)")
 
         Assert.Equal({"8::Head branch", "7:checked:Head shop"}, Rows(GetPage("documenttypeid=1002&DocumentID=21&DocumentShopID=1")))
+        Assert.Equal({"2::2", "3::Alpha", "1::Beta"}, Rows(GetPage("documenttypeid=1002&InvenID=1&DocumentID=21&DocumentShopID=1")))
 
         Query(BranchDB, "UPDATE documenttype SET OnlineMode=0 WHERE DocumentTypeID=17")
         Assert.Equal({"2::2", "3::Alpha", "1::Beta"}, Rows(GetPage("documenttypeid=17&DocumentID=21&DocumentShopID=1")))
