@@ -56,7 +56,7 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
                     ' head office too.
                     If InvId <> 1 AndAlso onlineMode = 1 Then
 
-                        Dim obj_Data As New List(Of IPConnection_Data)
+                        Dim obj_Data As List(Of IPConnection_Data)
                         ' Only the first row is used. An empty list throws at obj_Data(0), the
                         ' outer Catch shows its message, and no list is drawn.
                         obj_Data = Shops.GetIPConnection(objDB, objCnn, 1, "")
@@ -81,7 +81,7 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
                                     checkConHQ = False
                                 End If
                             Catch ex As Exception
-                                msgError.Text = ex.Message.ToString
+                                msgError.Text = ex.Message
                                 checkConHQ = False
                             End Try
                         End If
@@ -106,7 +106,7 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
             End If
 
         Catch ex As Exception
-            msgError.Text = ex.Message.ToString
+            msgError.Text = ex.Message
         End Try
 
 
@@ -245,7 +245,6 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
 
             Dim str As String = ""
             Dim array_chk As Integer()
-            Dim buff_chk As String = ""
             Dim strX As String
             Dim strB As New StringBuilder
             str = Request.Form("chk")
