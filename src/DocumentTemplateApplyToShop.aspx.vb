@@ -225,14 +225,9 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
     End Sub
     Function GetTemplateShopLink(ByVal xObjCnn As MySqlConnection) As DataTable
 
-        Dim dt As New DataTable
-
         ' A template is identified by the pair DocumentID and DocumentShopID. CInt throws when
         ' either is missing or not numeric.
-        dt = objDB.List("SELECT * FROM DocumentTemplateShopLink WHERE TemplateID=" & CInt(Request.QueryString("DocumentID")) & " AND TemplateShopID=" & CInt(Request.QueryString("DocumentShopID")), xObjCnn)
-
-
-        Return dt
+        Return objDB.List("SELECT * FROM DocumentTemplateShopLink WHERE TemplateID=" & CInt(Request.QueryString("DocumentID")) & " AND TemplateShopID=" & CInt(Request.QueryString("DocumentShopID")), xObjCnn)
 
     End Function
 
@@ -245,22 +240,18 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
 
             Dim str As String = ""
             Dim array_chk As Integer()
-            Dim strX As String
             Dim strB As New StringBuilder
             str = Request.Form("chk")
-
-            strX = ""
 
             ' With nothing checked, no chk field is posted and str is Nothing. Nothing <> "" is
             ' False, so the Else branch removes every link.
             If str <> "" Then
 
-                strX = str
-                If strX.IndexOf(",") >= 0 Then
+                If str.IndexOf(",") >= 0 Then
                     ' For example "3,7,12" gives array_chk {3,7,12}. Each item is converted to
                     ' Integer on assignment, so a non-numeric value throws and shows the error
                     ' alert.
-                    Dim MyArr() As String = strX.Split(",")
+                    Dim MyArr() As String = str.Split(",")
 
                     ReDim array_chk(-1)
 
@@ -272,7 +263,7 @@ Partial Public Class Inventory_DocumentTemplateApplyToShop
                 Else
                     ReDim array_chk(-1)
                     ReDim Preserve array_chk(array_chk.Length)
-                    array_chk(array_chk.Length - 1) = strX
+                    array_chk(array_chk.Length - 1) = str
                 End If
 
                 If array_chk.Length > 0 Then
